@@ -298,6 +298,29 @@ Partial Public Class frmPrincipal
         End If
         Return destino
     End Function
+    Private Sub CopyFileWithProgress(ByVal Origem As String, ByVal Destino As String)
+        Using leitura As New FileStream(Origem, FileMode.Open, FileAccess.Read), escrita As New FileStream(Destino, FileMode.Create, FileAccess.Write)
+            Dim buffer(65535) As Byte
+            Dim lidos As Integer = leitura.Read(buffer, 0, buffer.Length)
+            pb.Value = 0
+            Do While lidos > 0
+                escrita.Write(buffer, 0, lidos)
+                pb.Value = CInt(escrita.Length * 100 / leitura.Length)
+                Application.DoEvents()
+                lidos = leitura.Read(buffer, 0, buffer.Length)
+            Loop
+        End Using
+    End Sub
+    Private Function CheckForInternetConnection(ByVal url As String) As Boolean
+        Try
+            Dim requisicao As Net.WebRequest = Net.WebRequest.Create(If(url = "", strHTTP1, url))
+            requisicao.Timeout = 5000
+            requisicao.GetResponse().Close()
+            Return True
+        Catch
+            Return False
+        End Try
+    End Function
     Private Sub btnIdentificarApp_Click(sender As Object, e As EventArgs)
         Dim i As Integer = 0
         Dim VersaoATU As String
@@ -599,5 +622,26 @@ Partial Public Class frmPrincipal
             btnVoltarEtapa2.Enabled = True
             MessageBox.Show(ex.Message, " Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
+    End Sub
+    Private Sub btnAtualizar_Click(sender As Object, e As EventArgs) Handles btnAtualizar.Click
+        Dim PATHAPP As String = Application.StartupPath
+        Dim ZIPDLL As String
+
+        If Acao = "I" Then PATHAPP = Path.Combine(txtCamInst.Text.Trim, "SIS")
+        btnAtualizar.Enabled = False
+
+        For i As Integer = 0 To tabcompara.Rows.Count - 1
+            ZIPDLL = tabcompara.Rows(i).Item("DLL").ToString.ToLower.Replace(".dll", ".zip").Replace(".exe", ".zip")
+
+            If tabcompara.Rows(i).Item("X").ToString = "x" Then
+                lAtualizando.Text = "Atualizando: " + ZIPDLL
+                Me.Update()
+                Call UnZip(CaminhoNaPasta(Path.Combine(PATHAPP, "ZIP"), ZIPDLL), PATHAPP, False)
+            End If
+            pb.Value = CInt((i + 1) * 100 / tabcompara.Rows.Count)
+        Next
+        lAtualizando.Text = "Atualização concluída, clique em próximo."
+        btnProximoEtapa3.Enabled = True
+        btnVoltarEtapa3.Enabled = True
     End Sub
 End Class

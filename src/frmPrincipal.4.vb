@@ -470,6 +470,28 @@ Partial Public Class frmPrincipal
         End If
     End Function
 
+    Private Function TestaConn(ByVal Conexao As String) As String
+        Dim cn As FbConnection = Nothing
+        Try
+            Dim strConsql As New FbConnectionStringBuilder
+            strConsql.DataSource = Conexao.Substring(0, Conexao.IndexOf("/"))
+            strConsql.Port = Conexao.Substring(Conexao.IndexOf("/") + 1, Conexao.IndexOf(":") - Conexao.IndexOf("/") - 1)
+            strConsql.Database = Conexao.Substring(Conexao.IndexOf(":") + 1)
+            strConsql.ServerType = FbServerType.Default
+            strConsql.UserID = "FSCSCPI8"
+            strConsql.Password = "CHANGE_ME"
+
+            cn = New FbConnection(strConsql.ToString)
+            cn.Open()
+            cn.Close()
+            Return ""
+        Catch ex As Exception
+            Return ex.Message
+        Finally
+            If cn IsNot Nothing Then cn.Dispose()
+        End Try
+    End Function
+
     Public Function ExecSQL(consulta As String) As String
         Dim ip As String = txtFB.Text.Substring(0, txtFB.Text.IndexOf("/"))
         Dim porta As String = txtFB.Text.Substring(txtFB.Text.IndexOf("/") + 1, txtFB.TextLength - txtFB.Text.IndexOf("/") - 1)
@@ -526,6 +548,11 @@ Partial Public Class frmPrincipal
         End Try
 
     End Function
+
+    Private Sub ExecFile(ByVal Arquivo As String, ByVal Argumentos As String, ByVal Aguardar As Boolean)
+        Dim processo As Process = Process.Start(Arquivo, Argumentos)
+        If Aguardar Then processo.WaitForExit()
+    End Sub
 
     Public Function ExecScript() As String
         Dim pathExecSCR As String = Path.Combine(Application.StartupPath, "sisweb_scripts.exe")

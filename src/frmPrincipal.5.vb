@@ -60,6 +60,17 @@ Partial Public Class frmPrincipal
         Return dt
     End Function
 
+    Private Sub UnZip(ByVal ArquivoZIP As String, ByVal Pasta As String, ByVal Opcao As Boolean)
+        If Not File.Exists(ArquivoZIP) Then Exit Sub
+        Using zip As ZipArchive = ZipFile.OpenRead(ArquivoZIP)
+            For Each entrada As ZipArchiveEntry In zip.Entries
+                Dim destino As String = CaminhoNaPasta(Pasta, entrada.FullName)
+                Directory.CreateDirectory(Path.GetDirectoryName(destino))
+                If entrada.Name <> "" Then entrada.ExtractToFile(destino, True)
+            Next
+        End Using
+    End Sub
+
     Private Sub btnWSCI_Click(sender As Object, e As EventArgs) Handles btnWSCI.Click
 
         ' A blank or whitespace-only address skips the check and leaves the current icon
