@@ -35,10 +35,10 @@ Partial Public Class frmPrincipal
             picNET.Image = picNET.InitialImage
         End If
     End Sub
-    Private Sub Button1_Click(sender As Object, e As EventArgs)
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnSair.Click
         Me.Close()
     End Sub
-    Private Sub btnVoltarEtapa1_Click(sender As Object, e As EventArgs)
+    Private Sub btnVoltarEtapa1_Click(sender As Object, e As EventArgs) Handles btnVoltarEtapa1.Click
         Call tbPrin.TabPages.Remove(tabPageEtapa1)
         Call tbPrin.TabPages.Add(tabPageInicio)
         btnVoltarEtapa1.Enabled = False
@@ -66,7 +66,7 @@ Partial Public Class frmPrincipal
         Next
 
     End Sub
-    Private Sub btnProximoEtapa1_Click(sender As Object, e As EventArgs)
+    Private Sub btnProximoEtapa1_Click(sender As Object, e As EventArgs) Handles btnProximoEtapa1.Click
         btnCamInst.Image = My.Resources.pasta
         btnPacote.Image = My.Resources.pasta
 
@@ -174,11 +174,11 @@ Partial Public Class frmPrincipal
         lblApp2.Text = lblApp.Text
         Call btnDownload_Click(sender, e)
     End Sub
-    Private Sub btnVoltarEtapa2_Click(sender As Object, e As EventArgs)
+    Private Sub btnVoltarEtapa2_Click(sender As Object, e As EventArgs) Handles btnVoltarEtapa2.Click
         Call tbPrin.TabPages.Remove(tabPageEtapa2)
         Call tbPrin.TabPages.Add(tabPageEtapa1)
     End Sub
-    Private Sub btnProximoEtapa2_Click(sender As Object, e As EventArgs)
+    Private Sub btnProximoEtapa2_Click(sender As Object, e As EventArgs) Handles btnProximoEtapa2.Click
         Call tbPrin.TabPages.Remove(tabPageEtapa2)
         Call tbPrin.TabPages.Add(tabPageEtapa3)
         btnProximoEtapa3.Enabled = False
@@ -186,7 +186,7 @@ Partial Public Class frmPrincipal
         btnAtualizar.Enabled = True
         Call btnAtualizar_Click(sender, e)
     End Sub
-    Private Sub btnProximoEtapa3_Click(sender As Object, e As EventArgs)
+    Private Sub btnProximoEtapa3_Click(sender As Object, e As EventArgs) Handles btnProximoEtapa3.Click
         btnBD.Image = My.Resources.pasta
         btnDLL.Image = My.Resources.pasta
         Dim diFILES As New DirectoryInfo(Path.Combine(Application.StartupPath, "files"))
@@ -321,7 +321,7 @@ Partial Public Class frmPrincipal
             Return False
         End Try
     End Function
-    Private Sub btnIdentificarApp_Click(sender As Object, e As EventArgs)
+    Private Sub btnIdentificarApp_Click(sender As Object, e As EventArgs) Handles btnIdentificarApp.Click
         Dim i As Integer = 0
         Dim VersaoATU As String
         Dim ARQDLL As String
@@ -499,7 +499,7 @@ Partial Public Class frmPrincipal
             End If
         End If
     End Sub
-    Private Sub btnEtapa1_Click(sender As Object, e As EventArgs)
+    Private Sub btnEtapa1_Click(sender As Object, e As EventArgs) Handles btnEtapa1.Click
         If CheckForInternetConnection("") = False Then
             picNET.Image = picNET.ErrorImage
             If Acao = "A" Then
@@ -539,7 +539,7 @@ Partial Public Class frmPrincipal
 
         Call btnIdentificarApp_Click(sender, e)
     End Sub
-    Private Sub btnDownload_Click(sender As Object, e As EventArgs)
+    Private Sub btnDownload_Click(sender As Object, e As EventArgs) Handles btnDownload.Click
         Dim i As Integer = 0
         Dim CONTADORDOWNLOAD As Integer = 0
         Dim ZIPDLL As String

@@ -108,7 +108,7 @@ Partial Public Class frmPrincipal
 
 #Region "Banco Remoto"
 
-    Private Sub chkRemoto_Click(sender As Object, e As EventArgs)
+    Private Sub chkRemoto_Click(sender As Object, e As EventArgs) Handles chkRemoto.Click
 
         Dim IP As String = txtFB.Text.Trim
 

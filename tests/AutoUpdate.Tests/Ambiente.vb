@@ -13,6 +13,7 @@ Friend NotInheritable Class Ambiente
 
     Public Const Banco As String = "/var/lib/firebird/3.0/data/AUTOUPDATE.FDB"
     Public Shared ReadOnly PastaPrograma As String = Application.StartupPath
+    Public Shared ReadOnly PastaTestes As String = AppDomain.CurrentDomain.BaseDirectory
     Public ReadOnly Temp As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "autoupdate_" & Guid.NewGuid.ToString("N"))).FullName
     Public ReadOnly Web As String = Directory.CreateDirectory(Path.Combine(Temp, "web", "sisweb")).Parent.FullName
     Public ReadOnly Endereco As String = "http://127.0.0.1:" & PortaLivre() & "/"
@@ -67,12 +68,32 @@ Friend NotInheritable Class Ambiente
         Return Form
     End Function
 
+    ''' <summary>Abre o formulário em modo de atualização: o site padrão, Portal_SIS, está no IIS.</summary>
+    Public Function AbrirEmAtualizacao(Optional ByVal ServidoresNoAr As Boolean = True) As frmPrincipal
+        RegistrarSite("Portal_SIS")
+        Return Abrir(ServidoresNoAr)
+    End Function
+
     ''' <summary>Clica num botão ou caixa de seleção como o usuário: só se estiver visível e habilitado.</summary>
     Public Shared Sub Clicar(ByVal controle As Control)
         Assert.True(controle.Visible AndAlso controle.Enabled, controle.Name & " não está disponível")
         controle.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(controle, {EventArgs.Empty})
         Application.DoEvents()
     End Sub
+
+    ''' <summary>Processa as mensagens da janela até que a condição valha, por até 30 segundos.</summary>
+    Public Shared Sub Esperar(ByVal condicao As Func(Of Boolean))
+        Dim limite As Date = Date.Now.AddSeconds(30)
+        Do Until condicao() OrElse Date.Now > limite
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop
+    End Sub
+
+    ''' <summary>O programa de teste (tests/ProgramaExterno) que faz as vezes dos programas externos.</summary>
+    Public Shared Function Programa() As Byte()
+        Return File.ReadAllBytes(Path.Combine(PastaTestes, "ProgramaExterno.exe"))
+    End Function
 
     Private Sub Relogio_Tick(sender As Object, e As EventArgs) Handles Relogio.Tick
         For Each caixa As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
@@ -84,7 +105,7 @@ Friend NotInheritable Class Ambiente
     ''' <summary>Grava um zip com as entradas (nome, conteúdo em texto ou bytes).</summary>
     Public Shared Sub CriarZip(ByVal arquivo As String, ParamArray entradas As (Nome As String, Conteudo As Object)())
         Directory.CreateDirectory(Path.GetDirectoryName(arquivo))
-        Using zip As ZipArchive = ZipFile.Open(arquivo, ZipArchiveMode.Create)
+        Using zip As New ZipArchive(File.Create(arquivo), ZipArchiveMode.Create)
             For Each entrada In entradas
                 Dim dados As Byte() = If(TypeOf entrada.Conteudo Is String, Text.Encoding.UTF8.GetBytes(CStr(entrada.Conteudo)), CType(entrada.Conteudo, Byte()))
                 Using s As Stream = zip.CreateEntry(entrada.Nome).Open()
@@ -98,7 +119,7 @@ Friend NotInheritable Class Ambiente
     Public Sub PublicarVersao(ParamArray arquivos As (Arquivo As String, Versao As String)())
         CriarZip(Path.Combine(Web, "sisweb", "versao_sisweb.zip"), ("versao_sisweb.xml", VersaoXml(arquivos)))
         For Each a In arquivos
-            CriarZip(Path.Combine(Web, "sisweb", Path.ChangeExtension(a.Arquivo, ".zip")), (a.Arquivo, "conteúdo " & a.Versao), ("web/" & a.Arquivo & ".html", a.Versao))
+            CriarZip(Path.Combine(Web, "sisweb", Path.ChangeExtension(a.Arquivo.ToLower, ".zip")), (a.Arquivo, "conteúdo " & a.Versao), ("web/" & a.Arquivo & ".html", a.Versao))
         Next
     End Sub
 
