@@ -1,6 +1,7 @@
 ' Stand-in, compiled into the program: under Mono, My.Computer.Network.DownloadFile with showUI True
-' throws NullReferenceException in its progress dialog. This shadows My.Computer.Network and hands each
-' DownloadFile call on to Visual Basic's own DownloadFile, without the dialog.
+' throws NullReferenceException in its progress dialog, and Mono's DownloadFile does not create the
+' destination's folder as the .NET Framework's does. This shadows My.Computer.Network: each DownloadFile
+' call creates that folder and is handed on to Visual Basic's own DownloadFile, without the dialog.
 Namespace My
     Partial Friend Class MyComputer
         Public Shadows ReadOnly Property Network As RedeSemDialogo
@@ -14,6 +15,7 @@ Namespace My
         Inherits Global.Microsoft.VisualBasic.Devices.Network
 
         Public Shadows Sub DownloadFile(ByVal address As String, ByVal destinationFileName As String, ByVal userName As String, ByVal password As String, ByVal showUI As Boolean, ByVal connectionTimeout As Integer, ByVal overwrite As Boolean)
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(IO.Path.GetFullPath(destinationFileName)))
             MyBase.DownloadFile(address, destinationFileName, userName, password, False, connectionTimeout, overwrite)
         End Sub
     End Class
