@@ -312,8 +312,9 @@ Partial Public Class frmPrincipal
         End Using
     End Sub
     Private Function CheckForInternetConnection(ByVal url As String) As Boolean
+        If url = "" Then Return CheckForInternetConnection(strHTTP1) OrElse CheckForInternetConnection(strHTTP2)
         Try
-            Dim requisicao As Net.WebRequest = Net.WebRequest.Create(If(url = "", strHTTP1, url))
+            Dim requisicao As Net.WebRequest = Net.WebRequest.Create(url)
             requisicao.Timeout = 5000
             requisicao.GetResponse().Close()
             Return True

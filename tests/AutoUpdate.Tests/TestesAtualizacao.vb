@@ -8,11 +8,12 @@ Public Class TestesAtualizacao
         File.Copy(Path.Combine(Ambiente.PastaTestes, "AutoUpdate.exe"), Path.Combine(Pasta, "servico.exe"))
     End Sub
 
-    ''' <summary>sis.dll e sisweb.dll são novos; servico.exe tem a versão local.</summary>
-    Private Shared Function IniciarAtualizacao(ByVal amb As Ambiente) As frmPrincipal
+    ''' <summary>sis.dll e sisweb.dll são novos; servico.exe tem a versão local. Com PrimeiroForaDoAr, strHTTP1 não responde.</summary>
+    Private Shared Function IniciarAtualizacao(ByVal amb As Ambiente, Optional ByVal PrimeiroForaDoAr As Boolean = False) As frmPrincipal
         CriarServico()
         amb.PublicarVersao(("sis.dll", "2.0.0.0"), ("servico.exe", "1.0.0.0"), ("sisweb.dll", "3.1.0.0"))
         Dim f As frmPrincipal = amb.AbrirEmAtualizacao()
+        If PrimeiroForaDoAr Then f.strHTTP1 = "http://127.0.0.1:" & Ambiente.PortaLivre() & "/sisweb/"
         Ambiente.Clicar(f.btnEtapa1)
         Return f
     End Function
@@ -82,10 +83,10 @@ Public Class TestesAtualizacao
     End Sub
 
     <Fact>
-    Public Sub Download_BaixaOsMarcadosParaZIPEContaOsBaixados()
+    Public Sub Download_PrimeiroServidorForaDoAr_VerificaEBaixaDoSegundo()
         Using amb As New Ambiente()
-            Dim f As frmPrincipal = IniciarAtualizacao(amb)
-            f.strHTTP1 = "http://127.0.0.1:" & Ambiente.PortaLivre() & "/sisweb/"
+            Dim f As frmPrincipal = IniciarAtualizacao(amb, PrimeiroForaDoAr:=True)
+            Assert.Equal("2 arquivos encontrados.", f.lblApp.Text)
             Ambiente.Clicar(f.btnProximoEtapa1)
 
             Assert.Equal({"Download concluído, clique em próximo."}, amb.Mensagens)
