@@ -1,6 +1,7 @@
 Imports AutoUpdate.IniFile
 Imports System.IO
 Imports System.Management
+Imports System.Text.RegularExpressions
 Imports FirebirdSql.Data.FirebirdClient
 
 Partial Public Class frmPrincipal
@@ -504,7 +505,7 @@ Partial Public Class frmPrincipal
         End If
 
         If consulta.ToUpper.Contains("SET TERM") Then
-            consulta = consulta.ToUpper.Replace("SET TERM ^ ;", "").Replace("SET TERM ^;", "").Replace("SET TERM^;", "").Replace("SET TERM ; ^", "").Replace("SET TERM; ^", "").Replace("SET TERM;^", "").Replace("^", "").Replace("COMMIT;", "").Replace("COMMIT WORK;", "")
+            consulta = Regex.Replace(consulta, "('[^']*'|/\*[\s\S]*?\*/|--[^\n]*)|SET TERM ?\^ ?;|SET TERM ?; ?\^|\^(?!=)|COMMIT( WORK)?;", "$1", RegexOptions.IgnoreCase)
             consulta = consulta.Trim
         End If
 

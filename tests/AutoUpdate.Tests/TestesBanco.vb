@@ -8,8 +8,9 @@ Public Class TestesBanco
             Dim f As frmPrincipal = amb.AbrirEmAtualizacao()
             Dim sufixo As String = Guid.NewGuid.ToString("N").Substring(0, 20).ToUpper
 
-            Assert.Equal("", f.ExecSQL("CREATE TABLE T" & sufixo & " (ID INTEGER)"))
-            Assert.Equal("", f.ExecSQL("SET TERM ^ ;" & vbLf & "CREATE PROCEDURE P" & sufixo & " AS BEGIN INSERT INTO T" & sufixo & " VALUES (1); END^" & vbLf & "SET TERM ; ^"))
+            ' A CHECK só aceita o literal do bloco SET TERM intacto, com minúsculas e circunflexo.
+            Assert.Equal("", f.ExecSQL("CREATE TABLE T" & sufixo & " (V VARCHAR(5) CHECK (V = 'Ok^'))"))
+            Assert.Equal("", f.ExecSQL("SET TERM ^ ;" & vbLf & "CREATE PROCEDURE P" & sufixo & " AS BEGIN INSERT INTO T" & sufixo & " VALUES ('Ok^'); END^" & vbLf & "SET TERM ; ^"))
             Assert.Equal("", f.ExecSQL("EXECUTE PROCEDURE P" & sufixo))
             Dim repetida As String = f.ExecSQL("CREATE TABLE T" & sufixo & " (ID INTEGER)")
             Dim invalida As String = f.ExecSQL("SELEC 1 FROM RDB$DATABASE")
