@@ -24,7 +24,7 @@ Partial Public Class frmPrincipal
             Exit Sub
         End If
 
-        If txtFB.Text.Trim = "" Then
+        If txtFB.Text.Trim = "" Or Not txtFB.Text.Contains("/") Then
             MessageBox.Show("A porta do firebird deve ser informada, porta padrão (localhost/3050).", "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtFB.Focus()
             Exit Sub
@@ -452,6 +452,7 @@ Partial Public Class frmPrincipal
             End Try
 
         Catch ex As Exception
+            MessageBox.Show("Não foi possivél conectar na base de dados. ERRO:" & ex.Message.ToString, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return 0
         End Try
     End Function
@@ -494,6 +495,7 @@ Partial Public Class frmPrincipal
     End Function
 
     Public Function ExecSQL(consulta As String) As String
+        If Not txtFB.Text.Contains("/") Then Return "A porta do firebird deve ser informada, porta padrão (localhost/3050)."
         Dim ip As String = txtFB.Text.Substring(0, txtFB.Text.IndexOf("/"))
         Dim porta As String = txtFB.Text.Substring(txtFB.Text.IndexOf("/") + 1, txtFB.TextLength - txtFB.Text.IndexOf("/") - 1)
         Dim base As String = txtBase.Text.Trim

@@ -36,13 +36,16 @@ Public Class TestesConfiguracao
     End Sub
 
     <Fact>
-    Public Sub Confirma_RecusaBaseVaziaTimeoutForaDoIntervaloBaseInacessivelERepositorioLocal()
+    Public Sub Confirma_RecusaBaseVaziaFirebirdSemPortaTimeoutForaDoIntervaloBaseInacessivelERepositorioLocal()
         Using amb As New Ambiente()
             Dim f As frmPrincipal = AbrirConfiguracoes(amb)
             f.txtFB.Text = "localhost/3050"
             f.txtBase.Text = ""
             Ambiente.Clicar(f.btnProxInst)
             f.txtBase.Text = Ambiente.Banco
+            f.txtFB.Text = "localhost"
+            Ambiente.Clicar(f.btnProxInst)
+            f.txtFB.Text = "localhost/3050"
             f.tTimeOut.Text = "60"
             Ambiente.Clicar(f.btnProxInst)
             f.tTimeOut.Text = "30"
@@ -54,11 +57,12 @@ Public Class TestesConfiguracao
             f.txtRepositorio.Text = amb.Temp
             Ambiente.Clicar(f.btnProxInst)
 
-            Assert.Equal(4, amb.Mensagens.Count)
+            Assert.Equal(5, amb.Mensagens.Count)
             Assert.Equal("O caminho da base de dados deve ser informado.", amb.Mensagens(0))
-            Assert.Equal("Informe um intervalo de tempo em 3 a 59 minutos.", amb.Mensagens(1))
-            Assert.StartsWith("Não foi possivél conectar na base de dados. ERRO:", amb.Mensagens(2))
-            Assert.Equal("O diretório do repositório deve ser um diretório de rede.", amb.Mensagens(3))
+            Assert.Equal("A porta do firebird deve ser informada, porta padrão (localhost/3050).", amb.Mensagens(1))
+            Assert.Equal("Informe um intervalo de tempo em 3 a 59 minutos.", amb.Mensagens(2))
+            Assert.StartsWith("Não foi possivél conectar na base de dados. ERRO:", amb.Mensagens(3))
+            Assert.Equal("O diretório do repositório deve ser um diretório de rede.", amb.Mensagens(4))
             Assert.Equal(Color.White, f.txtBase.BackColor)
             Assert.Equal(Color.Red, f.txtRepositorio.BackColor)
             Assert.False(File.Exists(Config))
