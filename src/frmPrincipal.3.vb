@@ -221,44 +221,44 @@ Partial Public Class frmPrincipal
         End If
     End Sub
     Private Sub CarregaXML(ByVal ArquivoXML As String)
-        Dim xmlDOC As XmlReader = New XmlTextReader(ArquivoXML)
-        Dim Encontrou As Boolean = False
-        Dim EncontrouParametro As Boolean = False
+        Using xmlDOC As XmlReader = New XmlTextReader(ArquivoXML)
+            Dim Encontrou As Boolean = False
+            Dim EncontrouParametro As Boolean = False
 
-        dados.Reset()
-        While (xmlDOC.Read())
-            If Encontrou = False Then If xmlDOC.Name = "ROWDATA" Then Encontrou = True
+            dados.Reset()
+            While (xmlDOC.Read())
+                If Encontrou = False Then If xmlDOC.Name = "ROWDATA" Then Encontrou = True
 
-            If Encontrou = True Then
-                Select Case xmlDOC.NodeType
-                    Case XmlNodeType.Element
-                        If xmlDOC.HasAttributes = True Then
-                            Do While (xmlDOC.MoveToNextAttribute())
-                                If xmlDOC.Name = "RowState" Then
-                                Else
-                                    If xmlDOC.Name = "ARQUIVO" Then
-                                        If EncontrouParametro = True Then
-                                            dados.Tables.Add(tabela)
-                                        End If
-                                        tabela = New DataTable(xmlDOC.Value)
-                                        tabela.Columns.Add("CAMPO", GetType(String))
-                                        tabela.Columns.Add("CONTEUDO", GetType(String))
-
-                                        If EncontrouParametro = False Then
-                                            EncontrouParametro = True
-                                        End If
+                If Encontrou = True Then
+                    Select Case xmlDOC.NodeType
+                        Case XmlNodeType.Element
+                            If xmlDOC.HasAttributes = True Then
+                                Do While (xmlDOC.MoveToNextAttribute())
+                                    If xmlDOC.Name = "RowState" Then
                                     Else
-                                        tabela.Rows.Add(xmlDOC.Name, xmlDOC.Value)
+                                        If xmlDOC.Name = "ARQUIVO" Then
+                                            If EncontrouParametro = True Then
+                                                dados.Tables.Add(tabela)
+                                            End If
+                                            tabela = New DataTable(xmlDOC.Value)
+                                            tabela.Columns.Add("CAMPO", GetType(String))
+                                            tabela.Columns.Add("CONTEUDO", GetType(String))
+
+                                            If EncontrouParametro = False Then
+                                                EncontrouParametro = True
+                                            End If
+                                        Else
+                                            tabela.Rows.Add(xmlDOC.Name, xmlDOC.Value)
+                                        End If
                                     End If
-                                End If
-                            Loop
-                        End If
+                                Loop
+                            End If
 
-                End Select
-            End If
+                    End Select
+                End If
 
-        End While
-        xmlDOC.Close()
+            End While
+        End Using
         dados.Tables.Add(tabela)
 
     End Sub
@@ -361,7 +361,7 @@ Partial Public Class frmPrincipal
                 If diREPOSIT.Exists = False Then
                     MessageBox.Show("O diretório do repositório informado não é válido.", "Atenção", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Call btnConfDB_Click(sender, e)
-                    pgconfdb.TabIndex = 4
+                    pgconfdb.SelectedTab = tbReplica
                     txtRepositorio.ForeColor = Color.White
                     txtRepositorio.BackColor = Color.Red
                     txtRepositorio.Focus()

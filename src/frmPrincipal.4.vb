@@ -65,14 +65,14 @@ Partial Public Class frmPrincipal
 
         ret = TestaConn(ip & "/" & porta & ":" & base)
         If ret = "" Then
-            pgconfdb.TabIndex = 0
+            pgconfdb.SelectedTab = tbSCIM
             txtBase.ForeColor = Color.Black
             txtBase.BackColor = Color.White
             btnBD.Image = My.Resources.pasta_ok
         Else
             Cursor = Cursors.Default
             MessageBox.Show("Não foi possivél conectar na base de dados. ERRO:" & ret, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            pgconfdb.TabIndex = 0
+            pgconfdb.SelectedTab = tbSCIM
             txtBase.Focus()
             txtBase.ForeColor = Color.White
             txtBase.BackColor = Color.Red
@@ -82,10 +82,10 @@ Partial Public Class frmPrincipal
 
         If chkRepositorio.Checked = True Then
             chkRepositorio.Checked = txtRepositorio.Text.Trim <> ""
-            If Not txtRepositorio.Text.Trim.Contains("\\") Then
+            If chkRepositorio.Checked = True And Not txtRepositorio.Text.Trim.Contains("\\") Then
                 Cursor = Cursors.Default
                 MessageBox.Show("O diretório do repositório deve ser um diretório de rede.", "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                pgconfdb.TabIndex = 5
+                pgconfdb.SelectedTab = tbReplica
                 txtRepositorio.ForeColor = Color.White
                 txtRepositorio.BackColor = Color.Red
                 txtRepositorio.Focus()
@@ -298,7 +298,7 @@ Partial Public Class frmPrincipal
     End Sub
 
     Private Sub btnCamInst_Click(sender As Object, e As EventArgs) Handles btnCamInst.Click
-        btnBD.Image = My.Resources.pasta
+        btnCamInst.Image = My.Resources.pasta
         caminho.Description = "Selecione a pasta de instalação."
 
         Dim ret As Integer
@@ -438,7 +438,7 @@ Partial Public Class frmPrincipal
                 Return ret
             Catch ex As Exception
                 MessageBox.Show("Não foi possivél conectar na base de dados. ERRO:" & ex.Message.ToString, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                pgconfdb.TabIndex = 0
+                pgconfdb.SelectedTab = tbSCIM
                 txtBase.Focus()
                 txtBase.ForeColor = Color.White
                 txtBase.BackColor = Color.Red

@@ -95,6 +95,7 @@ Partial Public Class frmPrincipal
                         btnWSCI.Image = My.Resources.disconnected_16
                     End If
                 End If
+                r.Close()
             Catch ex As Exception
                 ' Request and connection errors get their own icon, so they can be told apart from
                 ' a reply that is not "Pong".
