@@ -120,9 +120,9 @@ Partial Public Class frmPrincipal
                 INI.SetKeyValue("Conexao", "SITEIIS", txtSite.Text.Trim + IIf(txtSiteComp.Text.Trim <> "", "_" & txtSiteComp.Text.Trim, ""))
             End If
         End If
-        Dim casa As String = txtBase.Text.Trim
-        If casa.Substring(casa.Length - 1, 1).Trim = "" Then
-            If casa.Contains("/") Then
+        Dim caminhoBase As String = txtBase.Text.Trim
+        If caminhoBase.Substring(caminhoBase.Length - 1, 1).Trim = "" Then
+            If caminhoBase.Contains("/") Then
                 txtBase.Text = txtBase.Text.Trim & "/"
             Else
                 txtBase.Text = txtBase.Text.Trim & "\"
@@ -308,7 +308,7 @@ Partial Public Class frmPrincipal
         End If
     End Sub
 
-    Private Sub btnpacote_Click(sender As Object, e As EventArgs) Handles btnPacote.Click
+    Private Sub btnPacote_Click(sender As Object, e As EventArgs) Handles btnPacote.Click
         btnPacote.Image = My.Resources.pasta
         arquivo.Title = "Selecione o pacote de instalação."
         arquivo.InitialDirectory = Application.StartupPath

@@ -35,7 +35,7 @@ Partial Public Class frmPrincipal
             picNET.Image = picNET.InitialImage
         End If
     End Sub
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnSair.Click
+    Private Sub btnSair_Click(sender As Object, e As EventArgs) Handles btnSair.Click
         Me.Close()
     End Sub
     Private Sub btnVoltarEtapa1_Click(sender As Object, e As EventArgs) Handles btnVoltarEtapa1.Click
