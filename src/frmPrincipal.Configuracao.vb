@@ -139,10 +139,10 @@ Partial Public Class frmPrincipal
         If chkCI.Checked = True Then
             INI.SetKeyValue("SCIM", "WS", txtWSSCIM.Text.Trim)
         End If
-        If File.Exists(Path.Combine(dir.FullName.ToString, "config.ini")) Then
-            File.Delete(Path.Combine(dir.FullName.ToString, "config.ini"))
+        If File.Exists(Path.Combine(dir.FullName, "config.ini")) Then
+            File.Delete(Path.Combine(dir.FullName, "config.ini"))
         End If
-        INI.Save(Path.Combine(dir.FullName.ToString, "config.ini"))
+        INI.Save(Path.Combine(dir.FullName, "config.ini"))
         INI = Nothing
 
         tbPrin.TabPages.Remove(tabconfig)
@@ -183,7 +183,7 @@ Partial Public Class frmPrincipal
             If Not dir.Exists Then
                 dir.Create()
             End If
-            If Not File.Exists(Path.Combine(dir.FullName.ToString, "config.ini")) Then
+            If Not File.Exists(Path.Combine(dir.FullName, "config.ini")) Then
                 txtPortaIIS.Text = PortaIIS
                 txtSiteIIS.Text = SiteIIS
                 txtFB.Text = "localhost/3050"
@@ -195,7 +195,7 @@ Partial Public Class frmPrincipal
                 chkRemoto.Checked = False
             Else
                 INI = New IniFile
-                INI.Load(Path.Combine(dir.FullName.ToString, "config.ini"), False)
+                INI.Load(Path.Combine(dir.FullName, "config.ini"), False)
                 txtPortaIIS.Text = INI.GetKeyValue("Conexao", "PORTAIIS")
                 If txtPortaIIS.Text.Trim = "" Then
                     txtPortaIIS.Text = PortaIIS
@@ -279,9 +279,7 @@ Partial Public Class frmPrincipal
         caminho.Description = "Selecione a pasta do banco de dados"
         caminho.SelectedPath = "c:\sydavia\"
 
-        Dim ret As Integer
-        ret = caminho.ShowDialog
-        If ret = Windows.Forms.DialogResult.OK Then
+        If caminho.ShowDialog = Windows.Forms.DialogResult.OK Then
             txtBase.Text = caminho.SelectedPath
         End If
     End Sub
@@ -290,9 +288,7 @@ Partial Public Class frmPrincipal
         btnDLL.Image = My.Resources.pasta
         arquivo.Title = "Biblioteca de conexão do firebird"
 
-        Dim ret As Integer
-        ret = arquivo.ShowDialog
-        If ret = Windows.Forms.DialogResult.OK Then
+        If arquivo.ShowDialog = Windows.Forms.DialogResult.OK Then
             txtDLL.Text = arquivo.FileName
         End If
     End Sub
@@ -301,9 +297,7 @@ Partial Public Class frmPrincipal
         btnCamInst.Image = My.Resources.pasta
         caminho.Description = "Selecione a pasta de instalação."
 
-        Dim ret As Integer
-        ret = caminho.ShowDialog
-        If ret = Windows.Forms.DialogResult.OK Then
+        If caminho.ShowDialog = Windows.Forms.DialogResult.OK Then
             txtCamInst.Text = caminho.SelectedPath
         End If
     End Sub
@@ -313,9 +307,7 @@ Partial Public Class frmPrincipal
         arquivo.Title = "Selecione o pacote de instalação."
         arquivo.InitialDirectory = Application.StartupPath
 
-        Dim ret As Integer
-        ret = arquivo.ShowDialog
-        If ret = Windows.Forms.DialogResult.OK Then
+        If arquivo.ShowDialog = Windows.Forms.DialogResult.OK Then
             txtPacote.Text = arquivo.FileName
             btnProximoEtapa1.Enabled = True
         End If
@@ -339,7 +331,6 @@ Partial Public Class frmPrincipal
     Private Sub frmPrincipal_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         If TemAtualizacaoAtualizador = True Then
             Dim pathZip As String = Path.Combine(Application.StartupPath, "ZIP")
-            Dim pathDest As String = Application.StartupPath
 
             If Acao = "I" Then
                 pathZip = Path.Combine(Path.Combine(txtCamInst.Text.Trim, "SIS"), "ZIP")
@@ -437,7 +428,7 @@ Partial Public Class frmPrincipal
 
                 Return ret
             Catch ex As Exception
-                MessageBox.Show("Não foi possivél conectar na base de dados. ERRO:" & ex.Message.ToString, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show("Não foi possivél conectar na base de dados. ERRO:" & ex.Message, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 pgconfdb.SelectedTab = tbSCIM
                 txtBase.Focus()
                 txtBase.ForeColor = Color.White
@@ -452,13 +443,12 @@ Partial Public Class frmPrincipal
             End Try
 
         Catch ex As Exception
-            MessageBox.Show("Não foi possivél conectar na base de dados. ERRO:" & ex.Message.ToString, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("Não foi possivél conectar na base de dados. ERRO:" & ex.Message, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return 0
         End Try
     End Function
 
     Private Sub btnTabelas_Click(sender As Object, e As EventArgs) Handles btnTabelas.Click
-        Dim dsHist As New DataSet
         Cursor = Cursors.Default
 
     End Sub
@@ -528,7 +518,7 @@ Partial Public Class frmPrincipal
 
             trans = cn.BeginTransaction()
 
-            comm.CommandText = consulta.ToString
+            comm.CommandText = consulta
             comm.CommandType = CommandType.Text
             comm.Connection = cn
             comm.Transaction = trans

@@ -45,7 +45,6 @@ Partial Public Class frmPrincipal
         btnIdentificarApp.Enabled = True
     End Sub
     Private Sub CarregaComparaInstalacao(ByVal versaoXML As String)
-        Dim f As Integer = 0
         tabcompara.Clear()
 
         Dim Desc As String
@@ -56,12 +55,11 @@ Partial Public Class frmPrincipal
 
         Call CarregaXML(versaoXML)
         For NUM = 0 To dados.Tables.Count - 1 'OBTENDO QUANTIDADE DE ARQUIVOS DA VERSAO ONLINE
-            f = NUM
-            ARQXML = dados.Tables(f).TableName
+            ARQXML = dados.Tables(NUM).TableName
 
-            Desc = LerXML(dados.Tables(f).TableName, "DESCRICAO")
-            VersaoATU = LerXML(dados.Tables(f).TableName, "VERSAOSTR")
-            V3264 = LerXML(dados.Tables(f).TableName, "V3264")
+            Desc = LerXML(dados.Tables(NUM).TableName, "DESCRICAO")
+            VersaoATU = LerXML(dados.Tables(NUM).TableName, "VERSAOSTR")
+            V3264 = LerXML(dados.Tables(NUM).TableName, "V3264")
             tabcompara.Rows.Add(My.Resources.download, Desc, "0.0.0.0", VersaoATU, ARQXML, "x", V3264)
         Next
 
@@ -71,8 +69,6 @@ Partial Public Class frmPrincipal
         btnPacote.Image = My.Resources.pasta
 
         If pCamInst.Visible = True Then
-            Dim PathSis As String
-
             If txtCamInst.Text.Trim = "" Then
                 MessageBox.Show("A pasta de instalação deve ser informada.", "Atenção", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 txtCamInst.Focus()
@@ -84,7 +80,6 @@ Partial Public Class frmPrincipal
 
             Dim diSIS As New DirectoryInfo(Path.Combine(txtCamInst.Text.Trim, "SIS"))
             If diSIS.Exists = False Then diSIS.Create()
-            PathSis = diSIS.FullName
 
             txtSiteIIS.Text = txtSite.Text.Trim + IIf(txtSiteComp.Text.Trim <> "", "_" & txtSiteComp.Text.Trim, "")
 
@@ -525,11 +520,11 @@ Partial Public Class frmPrincipal
         btnProximoEtapa1.Enabled = False
         btnVoltarEtapa1.Enabled = True
 
-        DataGridView1.Visible = If(Acao = "A", True, False)
-        lblApp.Visible = If(Acao = "A", True, False)
-        lblEtapa1.Visible = If(Acao = "A", True, False)
-        pIIS.Visible = If(Acao = "I", True, False)
-        pCamInst.Visible = If(Acao = "I", True, False)
+        DataGridView1.Visible = (Acao = "A")
+        lblApp.Visible = (Acao = "A")
+        lblEtapa1.Visible = (Acao = "A")
+        pIIS.Visible = (Acao = "I")
+        pCamInst.Visible = (Acao = "I")
 
         If Acao = "I" Then
             txtCamInst.Text = "C:\Sydavia"
