@@ -1,10 +1,5 @@
 Imports System.IO.Compression
-Imports System.ComponentModel
-Imports System.Data.SqlClient
 Imports System.IO
-Imports System.Management
-Imports System.Reflection
-Imports System
 
 Partial Public Class frmPrincipal
     Inherits System.Windows.Forms.Form

@@ -1,6 +1,4 @@
-Imports AutoUpdate.IniFile
 Imports System.IO
-Imports System.Management
 Imports System.Text.RegularExpressions
 Imports FirebirdSql.Data.FirebirdClient
 

@@ -1,9 +1,3 @@
-Imports System.Security.Cryptography
-Imports Microsoft.Win32
-Imports System.Windows.Forms
-
-Imports FirebirdSql.Data.FirebirdClient
-
 Partial Public Class frmPrincipal
     Inherits System.Windows.Forms.Form
 

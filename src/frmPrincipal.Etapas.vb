@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Xml
-Imports System.Data.SqlClient
 Partial Public Class frmPrincipal
     Inherits System.Windows.Forms.Form
 

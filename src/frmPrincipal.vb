@@ -1,7 +1,3 @@
-Imports System.Management
-Imports Microsoft.Web.Administration
-Imports FirebirdSql.Data.FirebirdClient
-
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class frmPrincipal
     Inherits System.Windows.Forms.Form
